@@ -1,3 +1,4 @@
+<Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()> _
 Partial Class nhap
     Inherits System.Windows.Forms.Form
 
@@ -3584,4 +3585,79 @@ Partial Class nhap
         Me.PerformLayout()
 
     End Sub
+    Friend WithEvents Label126 As System.Windows.Forms.Label
+    Friend WithEvents TextBox127 As System.Windows.Forms.TextBox
+    Friend WithEvents Label127 As System.Windows.Forms.Label
+    Friend WithEvents TextBox128 As System.Windows.Forms.TextBox
+    Friend WithEvents Label128 As System.Windows.Forms.Label
+    Friend WithEvents TextBox129 As System.Windows.Forms.TextBox
+    Friend WithEvents Label129 As System.Windows.Forms.Label
+    Friend WithEvents TextBox130 As System.Windows.Forms.TextBox
+    Friend WithEvents Label130 As System.Windows.Forms.Label
+    Friend WithEvents TextBox131 As System.Windows.Forms.TextBox
+    Friend WithEvents Label131 As System.Windows.Forms.Label
+    Friend WithEvents TextBox132 As System.Windows.Forms.TextBox
+    Friend WithEvents Label132 As System.Windows.Forms.Label
+    Friend WithEvents TextBox133 As System.Windows.Forms.TextBox
+    Friend WithEvents Label133 As System.Windows.Forms.Label
+    Friend WithEvents TextBox134 As System.Windows.Forms.TextBox
+    Friend WithEvents Label134 As System.Windows.Forms.Label
+    Friend WithEvents TextBox135 As System.Windows.Forms.TextBox
+    Friend WithEvents Label135 As System.Windows.Forms.Label
+    Friend WithEvents TextBox136 As System.Windows.Forms.TextBox
+    Friend WithEvents Label136 As System.Windows.Forms.Label
+    Friend WithEvents TextBox137 As System.Windows.Forms.TextBox
+    Friend WithEvents Label137 As System.Windows.Forms.Label
+    Friend WithEvents TextBox138 As System.Windows.Forms.TextBox
+    Friend WithEvents Label138 As System.Windows.Forms.Label
+    Friend WithEvents TextBox139 As System.Windows.Forms.TextBox
+    Friend WithEvents Label139 As System.Windows.Forms.Label
+    Friend WithEvents TextBox140 As System.Windows.Forms.TextBox
+    Friend WithEvents Label140 As System.Windows.Forms.Label
+    Friend WithEvents TextBox141 As System.Windows.Forms.TextBox
+    Friend WithEvents Label141 As System.Windows.Forms.Label
+    Friend WithEvents TextBox142 As System.Windows.Forms.TextBox
+    Friend WithEvents Label142 As System.Windows.Forms.Label
+    Friend WithEvents TextBox143 As System.Windows.Forms.TextBox
+    Friend WithEvents Label143 As System.Windows.Forms.Label
+    Friend WithEvents TextBox144 As System.Windows.Forms.TextBox
+    Friend WithEvents Label144 As System.Windows.Forms.Label
+    Friend WithEvents TextBox145 As System.Windows.Forms.TextBox
+    Friend WithEvents Label145 As System.Windows.Forms.Label
+    Friend WithEvents TextBox146 As System.Windows.Forms.TextBox
+    Friend WithEvents Label146 As System.Windows.Forms.Label
+    Friend WithEvents TextBox147 As System.Windows.Forms.TextBox
+    Friend WithEvents Label147 As System.Windows.Forms.Label
+    Friend WithEvents TextBox148 As System.Windows.Forms.TextBox
+    Friend WithEvents Label148 As System.Windows.Forms.Label
+    Friend WithEvents TextBox149 As System.Windows.Forms.TextBox
+    Friend WithEvents Label149 As System.Windows.Forms.Label
+    Friend WithEvents TextBox150 As System.Windows.Forms.TextBox
+    Friend WithEvents Label150 As System.Windows.Forms.Label
+    Friend WithEvents TextBox151 As System.Windows.Forms.TextBox
+    Friend WithEvents Label151 As System.Windows.Forms.Label
+    Friend WithEvents TextBox152 As System.Windows.Forms.TextBox
+    Friend WithEvents Label152 As System.Windows.Forms.Label
+    Friend WithEvents TextBox153 As System.Windows.Forms.TextBox
+    Friend WithEvents Label153 As System.Windows.Forms.Label
+    Friend WithEvents TextBox154 As System.Windows.Forms.TextBox
+    Friend WithEvents Label154 As System.Windows.Forms.Label
+    Friend WithEvents TextBox155 As System.Windows.Forms.TextBox
+    Friend WithEvents Label155 As System.Windows.Forms.Label
+    Friend WithEvents TextBox156 As System.Windows.Forms.TextBox
+    Friend WithEvents Label156 As System.Windows.Forms.Label
+    Friend WithEvents TextBox157 As System.Windows.Forms.TextBox
+    Friend WithEvents Label157 As System.Windows.Forms.Label
+    Friend WithEvents Bxoa As System.Windows.Forms.Button
+    Friend WithEvents exitnow As System.Windows.Forms.Button
+    Friend WithEvents Bghi As System.Windows.Forms.Button
+    Friend WithEvents Last As System.Windows.Forms.Button
+    Friend WithEvents Forward As System.Windows.Forms.Button
+    Friend WithEvents Previous As System.Windows.Forms.Button
+    Friend WithEvents First As System.Windows.Forms.Button
+    Friend WithEvents Bthem As System.Windows.Forms.Button
+    Friend WithEvents Bshowdata As System.Windows.Forms.Button
+    Friend WithEvents Button1 As System.Windows.Forms.Button
+    Friend WithEvents Button2 As System.Windows.Forms.Button
+    Friend WithEvents Button3 As System.Windows.Forms.Button
 End Class

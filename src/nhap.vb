@@ -2,10 +2,10 @@ Imports System.Data.OleDb
 Partial Public Class nhap
     Inherits System.Windows.Forms.Form
 
-    Dim ds As DataSet
+    Dim ds As New DataSet
     Dim CurrentRow As Integer
     Dim msql As String
-    Dim con As OleDbConnection
+    Dim con As New OleDbConnection
 
     Friend WithEvents Tid As System.Windows.Forms.TextBox
     Friend WithEvents thung As System.Windows.Forms.Panel
@@ -73,7 +73,7 @@ Partial Public Class nhap
         End If
     End Sub
 
-    Private Sub ExitNow_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub ExitNow_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles exitnow.Click
         ' A record with no id has not been saved yet, so it is saved before closing. Bghi_Click
         ' skips the save when dv is empty.
         If Tid.Text = Nothing Then Bghi_Click(sender, e)
@@ -83,12 +83,12 @@ Partial Public Class nhap
         Close()
     End Sub
 
-    Private Sub First_Click(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub First_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles First.Click
         CurrentRow = 0
         ShowData(CurrentRow)
     End Sub
 
-    Private Sub Previous_Click(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub Previous_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles Previous.Click
         If CurrentRow <> 0 Then
             CurrentRow = CurrentRow - 1
             ShowData(CurrentRow)
@@ -97,7 +97,7 @@ Partial Public Class nhap
         End If
     End Sub
 
-    Private Sub Forward_Click(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub Forward_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles Forward.Click
         ' With zero rows, Count - 1 is -1, so this moves forward anyway; ShowData then clears the
         ' fields.
         If CurrentRow = ds.Tables(_bang).Rows.Count - 1 Then
@@ -108,7 +108,7 @@ Partial Public Class nhap
         End If
     End Sub
 
-    Private Sub Last_Click(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub Last_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles Last.Click
         ' With zero rows this sets CurrentRow to -1.
         CurrentRow = ds.Tables(_bang).Rows.Count - 1
         ShowData(CurrentRow)
@@ -138,7 +138,7 @@ Partial Public Class nhap
             End If
         End If
     End Sub
-    Private Sub Bghi_Click(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub Bghi_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles Bghi.Click
         Dim cmd As New OleDbCommand
         Dim adta As New OleDbDataAdapter
         Dim chuoi1 As String
@@ -176,6 +176,7 @@ Partial Public Class nhap
                 con.Close()
                 ' There is no ORDER BY, so the record shown last depends on the order the database
                 ' returns rows.
+                CurrentRow = ds.Tables(_bang).Rows.Count - 1
                 ShowData(ds.Tables(_bang).Rows.Count - 1)
             Else
                 chuoi1 = "update " & _bang & " set dv=?"
@@ -267,8 +268,11 @@ Partial Public Class nhap
         End If
     End Sub
 
-    Private Sub Bshowdata_Click(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub Bshowdata_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles Bshowdata.Click
         If ds.Tables(_bang).Rows.Count > 0 Then
+            ' Shown before binding: Mono's grid binds again when its window is made, losing the
+            ' column settings below.
+            thung.Visible = True
             dluoi.DataSource = ds.Tables(_bang)
             dluoi.Columns(0).Frozen = True
             ' The id column is read-only so the key cannot be changed from the grid.
@@ -276,7 +280,6 @@ Partial Public Class nhap
             dluoi.Columns(_sltruong + 1).DefaultCellStyle.BackColor = Color.AntiqueWhite
             dluoi.Columns(0).DefaultCellStyle.BackColor = Color.AntiqueWhite
             dluoi.ColumnHeadersDefaultCellStyle.BackColor = Color.AntiqueWhite
-            thung.Visible = True
             dluoi.Focus()
         End If
     End Sub
@@ -287,7 +290,7 @@ Partial Public Class nhap
         thung.Visible = False
     End Sub
 
-    Private Sub Bthem_Click(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub Bthem_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles Bthem.Click
         Dim i As Integer
         ' Saves the pending new record before clearing the form for the next one.
         If Tid.Text = Nothing Then Bghi_Click(sender, e)
@@ -300,7 +303,7 @@ Partial Public Class nhap
         Tid.Text = Nothing
     End Sub
 
-    Private Sub Bxoa_Click(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub Bxoa_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles Bxoa.Click
         Dim cmd As New OleDbCommand
         Dim adta As New OleDbDataAdapter
         Dim chuoi1 As String
@@ -320,6 +323,7 @@ Partial Public Class nhap
             adta.Fill(ds, _bang)
             adta.Dispose()
             con.Close()
+            CurrentRow = 0
             ShowData(0)
         End If
     End Sub
@@ -342,7 +346,7 @@ Partial Public Class nhap
         thung.Visible = False
     End Sub
 
-    Private Sub Button2_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub Button2_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button2.Click
         Dim cmd As New OleDbCommand
         Dim adta As New OleDbDataAdapter
         Dim dong As DataGridViewRow = dluoi.Rows(dluoi.CurrentRow.Index)
@@ -403,7 +407,7 @@ Partial Public Class nhap
         MsgBox("Một bản ghi đã được cập nhật!")
     End Sub
 
-    Private Sub Button3_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub Button3_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button3.Click
         Dim dong As DataGridViewRow = dluoi.Rows(dluoi.CurrentRow.Index)
         Dim id As String = dong.Cells(_sltruong + 1).Value.ToString()
         Dim chuoi1 As String
@@ -430,7 +434,7 @@ Partial Public Class nhap
             MsgBox("Một bản ghi đã xóa!")
         End If
     End Sub
-    Private Sub Button1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub Button1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button1.Click
         ' " true " matches every row and removes the filter.
         Dim dk As String = " true "
         If ldv.Text <> Nothing Then

@@ -1,0 +1,1 @@
+create table dv (dv text, tendv text);
