@@ -128,8 +128,8 @@ Public Class BanGhiTest
                                          f.Activate()
                                          f.TextBox1.Focus()
                                          f.TextBox1.Text = ""
-                                         SendKeys.Send("1a.-2{BACKSPACE}3")
                                      End Sub,
+                                     Sub(f) SendKeys.Send("1a.-2{BACKSPACE}3"),
                                      Sub(f) Assert.Equal("13", f.TextBox1.Text))
     End Sub
 
@@ -138,8 +138,8 @@ Public Class BanGhiTest
         Chay(TaoTep("01,12,3.5,7"), Sub(f)
                                          f.Activate()
                                          f.TextBox1.Focus()
-                                         SendKeys.Send("{DOWN}")
                                      End Sub,
+                                     Sub(f) SendKeys.Send("{DOWN}"),
                                      Sub(f)
                                          Assert.Same(f.TextBox2, f.ActiveControl)
                                          SendKeys.Send("{UP}")
