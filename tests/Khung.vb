@@ -100,5 +100,4 @@ Module Khung
             End If
         Next
     End Sub
-
 End Module
