@@ -160,20 +160,23 @@ Partial Public Class nhap
                     cmd.Parameters.AddWithValue("@d" & i.ToString, Me.Controls("textbox" & i.ToString).Text)
                 Next
                 chuoi1 += ")"
-                con.Open()
-                cmd.CommandText = chuoi1
-                cmd.Connection = con
-                cmd.ExecuteNonQuery()
-                cmd.Dispose()
+                Try
+                    con.Open()
+                    cmd.CommandText = chuoi1
+                    cmd.Connection = con
+                    cmd.ExecuteNonQuery()
+                    cmd.Dispose()
 
-                ds.Dispose()
-                adta.Dispose()
-                ds.Clear()
+                    ds.Dispose()
+                    adta.Dispose()
+                    ds.Clear()
 
-                adta = New OleDbDataAdapter(msql, con)
-                adta.Fill(ds, _bang)
-                adta.Dispose()
-                con.Close()
+                    adta = New OleDbDataAdapter(msql, con)
+                    adta.Fill(ds, _bang)
+                    adta.Dispose()
+                Finally
+                    con.Close()
+                End Try
                 ' There is no ORDER BY, so the record shown last depends on the order the database
                 ' returns rows.
                 CurrentRow = ds.Tables(_bang).Rows.Count - 1
@@ -194,38 +197,41 @@ Partial Public Class nhap
                 chuoi1 += " where id=?"
                 ' CLng needs Tid to hold a whole number; a non-numeric id throws here.
                 cmd.Parameters.AddWithValue("@id", CLng(Tid.Text))
-                con.Open()
-                cmd.CommandText = chuoi1
-                cmd.Connection = con
-                cmd.ExecuteNonQuery()
-                'lu cong thuc
-                If TextBox125.Text = Nothing Then TextBox125.Text = "0"
-                cmd = New OleDbCommand
-                chuoi1 = "update " & _bang & " set d125=?"
-                cmd.Parameters.AddWithValue("@d125", TextBox125.Text)
-                For i = 126 To _sltruong
-                    If String.IsNullOrEmpty(Me.Controls("textbox" & i.ToString).Text) Then
-                        Me.Controls("textbox" & i.ToString).Text = "0"
-                    End If
-                    chuoi1 += ",d" & i.ToString & "=?"
-                    cmd.Parameters.AddWithValue("@d" & i.ToString, Me.Controls("textbox" & i.ToString).Text)
-                Next
-                chuoi1 += " where id=?"
-                cmd.Parameters.AddWithValue("@id", CLng(Tid.Text))
-                cmd.CommandText = chuoi1
-                cmd.Connection = con
-                cmd.ExecuteNonQuery()
-                'het
-                cmd.Dispose()
+                Try
+                    con.Open()
+                    cmd.CommandText = chuoi1
+                    cmd.Connection = con
+                    cmd.ExecuteNonQuery()
+                    'lu cong thuc
+                    If TextBox125.Text = Nothing Then TextBox125.Text = "0"
+                    cmd = New OleDbCommand
+                    chuoi1 = "update " & _bang & " set d125=?"
+                    cmd.Parameters.AddWithValue("@d125", TextBox125.Text)
+                    For i = 126 To _sltruong
+                        If String.IsNullOrEmpty(Me.Controls("textbox" & i.ToString).Text) Then
+                            Me.Controls("textbox" & i.ToString).Text = "0"
+                        End If
+                        chuoi1 += ",d" & i.ToString & "=?"
+                        cmd.Parameters.AddWithValue("@d" & i.ToString, Me.Controls("textbox" & i.ToString).Text)
+                    Next
+                    chuoi1 += " where id=?"
+                    cmd.Parameters.AddWithValue("@id", CLng(Tid.Text))
+                    cmd.CommandText = chuoi1
+                    cmd.Connection = con
+                    cmd.ExecuteNonQuery()
+                    'het
+                    cmd.Dispose()
 
-                ds.Dispose()
-                adta.Dispose()
-                ds.Clear()
+                    ds.Dispose()
+                    adta.Dispose()
+                    ds.Clear()
 
-                adta = New OleDbDataAdapter(msql, con)
-                adta.Fill(ds, _bang)
-                adta.Dispose()
-                con.Close()
+                    adta = New OleDbDataAdapter(msql, con)
+                    adta.Fill(ds, _bang)
+                    adta.Dispose()
+                Finally
+                    con.Close()
+                End Try
                 ShowData(CurrentRow)
             End If
         End If
@@ -392,6 +398,7 @@ Partial Public Class nhap
             cmd.CommandText = chuoi1
             cmd.Connection = con
             cmd.ExecuteNonQuery()
+            MsgBox("Một bản ghi đã được cập nhật!")
         Catch ex As Exception
             MsgBox("Dữ liệu chưa hợp lệ!")
         End Try
@@ -404,7 +411,6 @@ Partial Public Class nhap
 
         con.Close()
         cmd.Dispose()
-        MsgBox("Một bản ghi đã được cập nhật!")
     End Sub
 
     Private Sub Button3_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button3.Click
@@ -421,6 +427,7 @@ Partial Public Class nhap
                 cmd = New OleDbCommand(chuoi1, con)
                 cmd.Parameters.AddWithValue("@id", CLng(id))
                 cmd.ExecuteNonQuery()
+                MsgBox("Một bản ghi đã xóa!")
             Catch ex As Exception
                 MsgBox("Dữ liệu chưa hợp lệ!")
             End Try
@@ -431,7 +438,6 @@ Partial Public Class nhap
             adta.Dispose()
             con.Close()
             cmd.Dispose()
-            MsgBox("Một bản ghi đã xóa!")
         End If
     End Sub
     Private Sub Button1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button1.Click

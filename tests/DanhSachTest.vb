@@ -66,7 +66,7 @@ Public Class DanhSachTest
                                                                  Go(g, 0, 1, "60")
                                                                  Bam(f.Button2)
                                                                  Assert.Equal(12.0, Doc("select d1 from hd where dv='01'"))
-                                                                 Assert.Equal({"Một bản ghi đã được cập nhật!", "Dữ liệu chưa hợp lệ!", "Một bản ghi đã được cập nhật!"}, ThongBao())
+                                                                 Assert.Equal({"Một bản ghi đã được cập nhật!", "Dữ liệu chưa hợp lệ!"}, ThongBao())
                                                              End Sub)
     End Sub
 
