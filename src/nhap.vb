@@ -125,7 +125,7 @@ Partial Public Class nhap
             End If
         End If
     End Sub
-    ' Handles the KeyPress event on the Txt control.
+    ' The digit filter that nhap_Load attaches to the TextBox fields.
     Private Sub txt_KeyPress(ByVal sender As Object, _
         ByVal e As KeyPressEventArgs)
         ' Allows backspace and characters Char.IsNumber accepts; decimal points and minus signs
